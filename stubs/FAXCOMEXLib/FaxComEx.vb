@@ -1,7 +1,6 @@
 ' Stand-in for the Windows fax service's COM API (FAXCOMEXLib), which drives a fax device and is
 ' not rebuilt here. A fax server is a folder, and a submitted fax is queued in it as a text file,
 ' one a recipient. It holds only the members that faxptr calls.
-Imports System.IO
 
 Public Enum FAX_COVERPAGE_TYPE_ENUM
     fcptNONE
@@ -49,7 +48,7 @@ Public Class FaxDocument
     Public ReadOnly Property Sender As New FaxSender
     Public ReadOnly Property Recipients As New List(Of String)
 
-    ' Queues one job a recipient: a Name=value line for each field of the document and of its
+    ' Queues one job a recipient: a Name=value line for each field (not property) of the document and its
     ' sender, a blank line, the note, then the text of the file that Body names. Returns the job IDs.
     Public Function ConnectedSubmit(ByVal pFaxServer As FaxServer) As Object
         If pFaxServer.Folder Is Nothing Then Throw New InvalidOperationException("The fax server is not connected")

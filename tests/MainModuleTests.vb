@@ -48,7 +48,7 @@ Public Class MainModuleTests
             fields.Select(Function(field) "sender." & field.ToLower() & "=the " & field)).ToArray())
 
         Assert.Equal(2, jobs.Length)
-        Holds(String.Join("", jobs), "Recipient=555 1234", "Recipient=555 9876")
+        Holds(String.Join(Environment.NewLine, jobs), "Recipient=555 1234", "Recipient=555 9876")
         For Each job In jobs
             Holds(job, "DocumentName=fax.txt", "Subject=Alert", "CoverPageType=fcptNONE", "Priority=fptHIGH")
             Holds(job, fields.Select(Function(field) "Sender." & field & "=the " & field).ToArray())

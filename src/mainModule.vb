@@ -109,6 +109,7 @@ Module mainModule
                             Try
                                 Server.Connect(s(1))
                             Catch ex As Exception
+                                fileptr.Close()
                                 MsgBox("Error: Cannot connect to: " & s(1) & vbCrLf & " Error is: " & ex.Message())
                                 Exit Sub
                             End Try
@@ -187,6 +188,7 @@ Module mainModule
             Server.Disconnect()
         Catch ex As Exception
             ' Errors from opening, parsing or submitting all end here.
+            If Not fileptr Is Nothing Then fileptr.Close()
             MsgBox("Error: " & ex.Message())
             Exit Sub
 

@@ -26,9 +26,9 @@ Public Class MainModuleTests
         Return Directory.GetFiles(Server).Select(Function(job) File.ReadAllText(job)).ToArray()
     End Function
 
-    ' Main leaves a command file open when it fails, so each run gets a new one.
+    ' Each run writes the same command file, which a run that failed must have closed.
     Private Function Send(ByVal box As Boolean, ByVal ParamArray lines() As String) As String()
-        Dim commands = Path.Combine(Root, Path.GetRandomFileName())
+        Dim commands = Path.Combine(Root, "fax.txt")
         File.WriteAllLines(commands, lines)
         Return Run(box, commands)
     End Function

@@ -63,7 +63,7 @@ Module mainModule
         ' The relative path is resolved against the current working directory, so starting the
         ' tool from another folder reports the DLL as missing.
         If File.Exists("Interop.FAXCOMEXLib.dll") = False Then
-            MsgBox("Interop.FAXCOMEXLib.dll file is missing", 0)
+            MsgBox("Interop.FAXCOMEXLib.dll file is missing", MsgBoxStyle.OKOnly)
             Exit Sub
         End If
 

@@ -67,7 +67,6 @@ Module mainModule
             Exit Sub
         End If
 
-        Dim v As Object
         Dim s() As String
         Dim faxtext As String
         Dim doc As Object
@@ -184,7 +183,7 @@ Module mainModule
             ' wherever it appears.
             doc.Note = faxtext
             ' Submission goes through the server connected by a server= line.
-            v = doc.ConnectedSubmit(Server)
+            doc.ConnectedSubmit(Server)
             Server.Disconnect()
         Catch ex As Exception
             ' Errors from opening, parsing or submitting all end here.
